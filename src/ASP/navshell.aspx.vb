@@ -17,9 +17,6 @@ Namespace ASP
         Private Shared stringResource As Object
         Private Shared fileDependencies As Object
 
-        Protected form1 As HtmlForm
-        Protected litHead As Literal
-
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/navshell.aspx"
             ' These fields are shared across all requests, so the string resource and dependency
