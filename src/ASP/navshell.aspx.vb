@@ -15,7 +15,7 @@ Namespace ASP
 
         Private Shared initialized As Boolean
         Private Shared stringResource As Object
-        Private Shared fileDependencies As Object
+        Private Shared wrappedFileDependencies As Object
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/navshell.aspx"
@@ -27,7 +27,7 @@ Namespace ASP
                 Dim dependencies(1) As String
                 dependencies(0) = "~/navshell.aspx"
                 dependencies(1) = "~/navshell.aspx.vb"
-                fileDependencies = GetWrappedFileDependencies(dependencies)
+                wrappedFileDependencies = GetWrappedFileDependencies(dependencies)
                 initialized = True
             End If
             ' The value is in seconds. It runs for every instance, unlike the shared setup above.
@@ -319,7 +319,7 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             Me.SetStringResourcePointer(stringResource, 0)
             BuildControlTree(Me)
-            AddWrappedFileDependencies(fileDependencies)
+            AddWrappedFileDependencies(wrappedFileDependencies)
             ' After this call, reading QueryString, Form or Cookies runs request validation and
             ' throws HttpRequestValidationException on flagged input. That includes the reads in
             ' RenderForm1.
