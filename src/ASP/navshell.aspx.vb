@@ -130,10 +130,8 @@ Namespace ASP
             pane.ID = "topLeftPane"
             Dim content As LiteralControl
             Dim parser As IParserAccessor
-            Dim size As New Unit(100.0, UnitType.Percentage)
-            pane.Width = size
-            size = New Unit(100.0, UnitType.Percentage)
-            pane.Height = size
+            pane.Width = New Unit(100.0, UnitType.Percentage)
+            pane.Height = New Unit(100.0, UnitType.Percentage)
             pane.Scrolling = SplitterPaneScrolling.None
             content = BuildPaneContent()
             parser = pane
@@ -158,10 +156,8 @@ Namespace ASP
             Dim pane As RadPane
             Dim trailingSpace As LiteralControl
             Dim parser As IParserAccessor
-            Dim size As New Unit(100.0, UnitType.Percentage)
-            splitter.Height = size
-            size = New Unit(100.0, UnitType.Percentage)
-            splitter.Width = size
+            splitter.Height = New Unit(100.0, UnitType.Percentage)
+            splitter.Width = New Unit(100.0, UnitType.Percentage)
             splitter.Orientation = System.Web.UI.WebControls.Orientation.Horizontal
             splitter.Skin = "Metro"
             ' The splitter stays hidden until its client-side initialization has sized it.
