@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Http
-Imports System.Text.RegularExpressions
 Imports System.Web
 Imports Npgsql
 Imports Xunit
